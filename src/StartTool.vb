@@ -57,9 +57,9 @@ Module StartTool
 
     Private Function loadDokument() As Boolean
         Dim bVersionOK As Boolean = False
-        Dim iverfolgreich As Integer = isCatiaRunning()
+        Dim iCatiaInstanzen As Integer = isCatiaRunning()
         Dim response As Microsoft.VisualBasic.MsgBoxResult
-        If iverfolgreich > 0 Then
+        If iCatiaInstanzen > 0 Then
             ' With several CNEXT processes, only the instance returned here is checked. That is
             ' why the second message asks the user to close all instances.
             CATIA = GetObject(, "CATIA.Application")
@@ -80,10 +80,10 @@ Module StartTool
 
         response = Nothing
 
-        If iverfolgreich = 0 Then
+        If iCatiaInstanzen = 0 Then
             response = MsgBox("Es konnte keine gültige CATIA-Instanz geladen werden." & vbNewLine & "Bitte öffnen Sie CATIA V" & version & " R" & release & " SP" & sp & ".",
                                MsgBoxStyle.RetryCancel, "Check-Out")
-        ElseIf Not iverfolgreich = 0 And Not bVersionOK Then
+        ElseIf Not iCatiaInstanzen = 0 And Not bVersionOK Then
             response = MsgBox("Es konnte keine gültige CATIA-Instanz geladen werden." & vbNewLine & "Bitte schließen sie alle CATIA-Instanzen und öffnen Sie CATIA V" & version & " R" & release & " SP" & sp & ".",
                                MsgBoxStyle.RetryCancel, "Check-Out")
         End If
