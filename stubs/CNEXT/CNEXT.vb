@@ -55,8 +55,9 @@ End Class
 Module CNEXT
     Sub Main(args As String())
         Runtime.Remoting.Channels.ChannelServices.RegisterChannel(New Runtime.Remoting.Channels.Ipc.IpcChannel("CATIA.Application"), False)
-        Runtime.Remoting.RemotingServices.Marshal(New Session(args), "CATIA.Application")
-        Console.WriteLine("CATIA V" & args(0) & " R" & args(1) & " SP" & args(2) & " ready")
+        Dim session As New Session(args)
+        Runtime.Remoting.RemotingServices.Marshal(session, "CATIA.Application")
+        Console.WriteLine("CATIA V" & session.Version & " R" & session.Release & " SP" & session.ServicePack & " ready")
         Threading.Thread.Sleep(Threading.Timeout.Infinite)
     End Sub
 End Module
